@@ -65,7 +65,7 @@ Public Class MainWindow
         '3-Sieve of Eratothenes-Again next Part
         Dim Data As List(Of Boolean) = New List(Of Boolean)
         ' Data index i stands for M + i.
-        For i As BigInteger = M To N - 1
+        For i As BigInteger = M To N
             Data.Add(True)
         Next
         Dim Sqrt As BigInteger = SqrtN(N)
@@ -85,12 +85,12 @@ Public Class MainWindow
             Next
         Next
         'All cases You don't need anymore: M >= N
-        'Case: M < SqrtN(N)
-        If M < SqrtN(N) Then
+        'Case: M <= SqrtN(N)
+        If M <= SqrtN(N) Then
             For A As BigInteger = M To Sqrt
-                If Data(CInt(A)) = True Then
+                If Data(CInt(A - M)) = True Then
                     For k As BigInteger = A * 2 To N Step A
-                        Data(CInt(k)) = False
+                        Data(CInt(k - M)) = False
                     Next
                 End If
             Next

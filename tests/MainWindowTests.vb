@@ -22,6 +22,11 @@ Public Class MainWindowTests
         Return CType(Sieve.Invoke(Window, New Object() {N}), List(Of BigInteger))
     End Function
 
+    Private Shared Function SieveOfEratosthenes(ByVal M As BigInteger, ByVal N As BigInteger, ByVal PiPrime As List(Of BigInteger)) As List(Of BigInteger)
+        Dim Sieve As MethodInfo = Window.GetType().GetMethod("SieveOfEratosthenes", BindingFlags.NonPublic Or BindingFlags.Instance, {GetType(BigInteger), GetType(BigInteger), GetType(List(Of BigInteger))})
+        Return CType(Sieve.Invoke(Window, New Object() {M, N, PiPrime}), List(Of BigInteger))
+    End Function
+
     <Fact>
     Public Sub WindowGetsThePrimesFrom2To120000()
         Dim Primes As List(Of BigInteger) = SieveOfEratosthenes(120000)
@@ -39,5 +44,13 @@ Public Class MainWindowTests
     <InlineData(49, "2, 3, 5, 7, 11, 13, 17, 19, 23, 29, 31, 37, 41, 43, 47")>
     Public Sub SquaresOfPrimesAreCrossedOut(ByVal N As Integer, ByVal Expected As String)
         Assert.Equal(Expected, String.Join(", ", SieveOfEratosthenes(N)))
+    End Sub
+
+    ' Known primes that stop below the root of N leave the segment to cross out with its own primes.
+    <Theory>
+    <InlineData(2, 10)>
+    <InlineData(3, 100)>
+    Public Sub SegmentAfterKnownPrimesBelowTheRootMatchesTheWholeSieve(ByVal LargestKnown As Integer, ByVal N As Integer)
+        Assert.Equal(SieveOfEratosthenes(N), SieveOfEratosthenes(2, N, SieveOfEratosthenes(LargestKnown)))
     End Sub
 End Class
