@@ -41,9 +41,8 @@ Public Class MainWindow
     End Function
 
     Private Function SieveOfEratosthenes(ByVal M As BigInteger, ByVal N As BigInteger, ByVal PiPrime As List(Of BigInteger)) As List(Of BigInteger) 'M: Left Bounds: N: Right Bounds
-        Dim PrimeList As List(Of BigInteger) = New List(Of BigInteger)
         ' This shares the caller's list, so new primes are appended to PiPrime itself.
-        PrimeList = PiPrime
+        Dim PrimeList As List(Of BigInteger) = PiPrime
         ' Starting past the largest known prime makes every Table entry a proper multiple, so no
         ' listed prime crosses itself out.
         If M <= PiPrime(PiPrime.Count - 1) Then
