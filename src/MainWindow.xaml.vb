@@ -33,7 +33,7 @@ Public Class MainWindow
         '3- Return all Unmarked Values
         For i As BigInteger = 0 To LIST.Count - 1
             If LIST(CInt(i)) = True Then
-                PrimeList.Add(CInt(i) + 2)
+                PrimeList.Add(i + 2)
             End If
         Next
 
