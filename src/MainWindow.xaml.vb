@@ -85,7 +85,7 @@ Public Class MainWindow
         Next
         'All cases You don't need anymore: M >= N
         'Case: M <= SqrtN(N)
-        If M <= SqrtN(N) Then
+        If M <= Sqrt Then
             For A As BigInteger = M To Sqrt
                 If Data(CInt(A - M)) = True Then
                     For k As BigInteger = A * 2 To N Step A
